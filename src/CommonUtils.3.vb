@@ -7,13 +7,6 @@ Imports System.Text
 
 Partial Module CommonUtils
 
-    Public Const DefaultFontSize As Single = 10.0                      ' 標準フォントサイズ ※frmSmpに記載ある場合は修正すること
-    ''' <summary>
-    ''' Concatenating vbNullString adds nothing, so this equals vbCrLf. b_FilTxtI appends it after
-    ''' every line it reads.
-    ''' </summary>
-    Public Const CrLf As String = vbNullString & vbCrLf                ' csv互換により
-
     Private _instanceMutex As System.Threading.Mutex
 
     Public Function b_Dev() As Boolean

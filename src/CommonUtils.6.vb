@@ -9,7 +9,6 @@ Imports System.Text
 Imports System.Threading
 
 Partial Module CommonUtils
-    Public Const CrLf As String = vbCrLf
 
     ''' <summary> クリップボード取出し行数 </summary>
     ''' <param name="qClp"> クリップボード（空もあり）</param>

@@ -9,8 +9,6 @@ Partial Module CommonUtils
 
     '------------------------------------------------------------------------------
 
-    Public Const z0PwdKey As String = "<PASSWORD_KEY>"        'パスワード設定キー
-    Public Const z0PwdKey2 As String = "<PASSWORD_KEY_2>"     'パスワード設定キー
 
     '------------------------------------------------------------------------------
     '日付変換
@@ -768,7 +766,7 @@ Partial Module CommonUtils
 
     '------------------------------------------------------------------------------
     'Windows version 取得
-    Public Function GetWindowsVersion(ByRef jRetVer As Decimal) As String
+    Public Function GetWindowsVersion(Optional ByRef jRetVer As Decimal = 0) As String
 
         Dim qRetOs As String = ""
 
@@ -1134,9 +1132,6 @@ Partial Module CommonUtils
 
     '------------------------------------------------------------------------------
     'ファイルパスから関連付けてあるアプリのファイルパスを返す
-    <System.Runtime.InteropServices.DllImport("shell32.dll")> _
-    Public Function FindExecutable(ByVal lpFile As String, ByVal lpDirectory As String, ByVal lpResult As System.Text.StringBuilder) As Integer
-    End Function
     Public Function q_RefFil(qPthFil As String) As String
 
         q_RefFil = ""

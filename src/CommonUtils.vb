@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Text
 Imports System.Runtime.InteropServices
-Partial Module CommonUtils
+Partial Public Module CommonUtils
 #Region "AppStr"
     Public o0App As AppStr
 #End Region
