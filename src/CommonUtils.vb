@@ -86,7 +86,7 @@ Partial Public Module CommonUtils
     '===================================================================================================
     '-- グループ -----------------------------------------------------------------------------------------
     '行Ａ
-    Public GroupRecords() As GrpStr
+    Public GroupRecords(MaxGroupCount) As GrpStr
 
     Public Const z0GrpColClaC As Integer = 1
     Public Const z0GrpColClaN As Integer = 2
@@ -100,7 +100,7 @@ Partial Public Module CommonUtils
     Public DummyFlags() As Boolean
     Public DummyNumbers() As Integer
     Public LinkNumbers() As Integer
-    Public ClassTexts() As String
+    Public ClassTexts(MaxClassCount) As String
     Public DummyTexts() As String
     Public LinkTexts() As String
     Public SavedPayTexts() As String '店コード店名の配列
