@@ -909,7 +909,7 @@ LeaveProc:
                              ByVal bLarge As Boolean, _
                              ByRef oRetIco As Drawing.Icon) As Boolean
 
-        b_AppIco = True
+        b_AppIco = False
 
         Dim nBig As Integer
         Dim nIcon As Integer
