@@ -57,14 +57,21 @@ Public Class SystemTests
     <Fact>
     Public Sub ControlPanelApplets()
         Dim log = Environment.GetEnvironmentVariable("CONTROL_PANEL_LOG")
+        ' one applet at a time: what the stand-in program records when the code is opened
+        Dim opens = Function(code As String) As String
+                        File.WriteAllText(log, "")
+                        a_ControlePanel(code)
+                        Wait(Function() File.ReadAllText(log).EndsWith(vbLf))
+                        Return File.ReadAllText(log).TrimEnd()
+                    End Function
+        Assert.Equal("intl.cpl", opens("ARA"))
+        Assert.Equal("control.exe fonts", opens("fnt"))
+        Assert.Equal("control.exe main.cpl @1", opens("Kbd"))
+        Assert.Equal("telephon.cpl", opens("tel"))
         File.WriteAllText(log, "")
-        a_ControlePanel("ARA")
-        a_ControlePanel("fnt")
         a_ControlePanel("zzz")
-        a_ControlePanel("Kbd")
-        Assert.True(Wait(Function() File.ReadAllLines(log).Length >= 3))
         Threading.Thread.Sleep(500)
-        Assert.Equal({"control.exe fonts", "control.exe main.cpl @1", "intl.cpl"}, File.ReadAllLines(log).OrderBy(Function(l) l))
+        Assert.Equal("", File.ReadAllText(log))
         Assert.Throws(Of NullReferenceException)(Sub() a_ControlePanel(Nothing))
     End Sub
 
