@@ -39,6 +39,13 @@ export FTP_URL=ftp://127.0.0.1:$port FTP_ROOT=$srv/ftp FTP_USER=ftptest FTP_PASS
 port=$(free_port)
 /usr/bin/python3 -m aiosmtpd -n -l "127.0.0.1:$port" -c aiosmtpd.handlers.Mailbox "$srv/mail" & pids+=($!)
 export SMTP_PORT=$port SMTP_MAILDIR=$srv/mail
+# CUPS with one queue (its device is never written to), the default printer for the printing jobs.
+if ! lpstat -r 2>/dev/null | grep -q "is running"; then
+    cupsd -f & pids+=($!)
+    for _ in $(seq 50); do lpstat -r 2>/dev/null | grep -q "is running" && break; sleep 0.2; done
+fi
+lpadmin -p TestPrinter -E -v socket://127.0.0.1:9 -m drv:///sample.drv/generic.ppd 2>/dev/null
+lpadmin -d TestPrinter
 sleep 1
 
 export LANG=ja_JP.UTF-8 MONO_IOMAP=all DOTNET_CLI_UI_LANGUAGE=en VSLANG=1033 DOTNET_NOLOGO=1 DOTNET_CLI_TELEMETRY_OPTOUT=1
