@@ -293,20 +293,14 @@ Public Class TextTests
                       For i = 0 To s.Length - 1 : plain(pos - 1 + i) = s(i) : Next
                   End Sub
         put(21, "AP01") : put(31, "PRO") : put(41, "025") : put(51, "X01") : put(61, "05") : put(71, "HELLO")
-        Dim shifted = New StringBuilder()
-        For i = 1 To plain.Length
-            shifted.Append(If(i = 11, "3"c, ChrW(AscW(plain(i - 1)) + 3)))
-        Next
+        Dim shifted = Function() String.Concat(Enumerable.Range(1, plain.Length).Select(
+                          Function(i) If(i = 11, "3"c, ChrW(AscW(plain(i - 1)) + 3))))
         Dim users = 0, appId = "", edi = "", extId = "", extInf = ""
-        a_Lic5Dec(shifted.ToString, users, appId, edi, extId, extInf)
+        a_Lic5Dec(shifted(), users, appId, edi, extId, extInf)
         Assert.Equal({"AP01", "PRO", "X01", "HELLO"}, {appId, edi, extId, extInf})
         Assert.Equal(25, users)
         put(51, z0FilMdbSet)
-        shifted.Clear()
-        For i = 1 To plain.Length
-            shifted.Append(If(i = 11, "3"c, ChrW(AscW(plain(i - 1)) + 3)))
-        Next
-        a_Lic5Dec(shifted.ToString, users, appId, edi, extId, extInf)
+        a_Lic5Dec(shifted(), users, appId, edi, extId, extInf)
         Assert.Equal({"AP01", "", ""}, {appId, extId, extInf})
         ' garbage: in a single-byte code page a character below the shift has no code, and every field is cleared
         Dim culture = Threading.Thread.CurrentThread.CurrentCulture
