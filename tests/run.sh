@@ -18,6 +18,7 @@ port=$(free_port)
 /usr/bin/python3 -m http.server "$port" --bind 127.0.0.1 --directory "$srv/http" >/dev/null 2>&1 & pids+=($!)
 export HTTP_ROOT=$srv/http HTTP_URL=http://127.0.0.1:$port
 id ftptest >/dev/null 2>&1 || useradd -M -s /bin/bash ftptest
+usermod -d "$srv/ftp" ftptest  # vsftpd changes to the home folder before local_root
 echo 'ftptest:ftp-secret' | chpasswd
 chown ftptest "$srv/ftp"
 port=$(free_port)
