@@ -381,7 +381,7 @@ Partial Module CommonUtils
             '新しい要素にテキストノードを追加して値を設定
             nodeList = docRoot.GetElementsByTagName(qAddTag)
             If nodeList.Count > 0 Then
-                nodeList.Item(0).InnerText = qAddDat
+                nodeList.Item(nodeList.Count - 1).InnerText = qAddDat
             End If
 
             'ファイルに上書き保存する

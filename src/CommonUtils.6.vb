@@ -127,6 +127,7 @@ JmpEnd:
             qTxt = q_PwdDec(2, qTxt, z0Flg)
             ' 列情報を分割
             a_ClpAryRow(qTxt, j, qClpRow) ' 行分割
+            If qClpRow(j) = "" Then j -= 1 ' 最後の改行の後の空行は数えない
             Select Case nKnd ' 0～
                 ' Kind 1 only reads. It returns 1 without touching the file, and oRetExc is filled
                 ' only when the row has at least four columns.
@@ -349,6 +350,7 @@ JmpEnd:
                     Next l
                     z0Col = nPos
                 Case Else
+                    ReDim Preserve qBuf(z0Ret + 1) : qRetFolA = qBuf
                     z0Col = z0Ret
             End Select
         Catch ex As Exception

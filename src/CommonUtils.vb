@@ -180,11 +180,12 @@ Partial Public Module CommonUtils
                     'CMD 等
                     'プロセス中断
                     ShellProcess.Kill()
-                ' After Close and Dispose, the same static object is reused by later calls.
+                ' After Close and Dispose, a new object serves later calls.
                 Case Else
                     'プロセスクローズ
                     ShellProcess.Close()
                     ShellProcess.Dispose()
+                    ShellProcess = New Diagnostics.Process
             End Select
         Catch ex As Exception
         End Try

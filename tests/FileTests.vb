@@ -161,7 +161,9 @@ Public Class FileTests
         Assert.Equal(3, n_FolSubGen(root, False, fol))
         Assert.Equal(7, n_FolSubGen(root, True, fol))
         Assert.Equal(-1, n_FolSubGen(root & "\missing", True, fol))
+        fol = Nothing
         Assert.Equal(3, n_FolSubRoot(root, False, fol))
+        Assert.Equal({"a", "copy", "d"}, fol.Skip(1).Take(3).Select(Function(x) Path.GetFileName(x)).OrderBy(Function(x) x))
         Assert.Equal(4, n_FolSubRoot(root, True, fol))
         Assert.Equal({"b", "b", "c", "c"}, fol.Skip(1).Take(4).Select(Function(x) Path.GetFileName(x)).OrderBy(Function(x) x))
         Assert.Equal(-1, n_FolSubRoot(root & "\missing", True, fol))
@@ -315,6 +317,17 @@ Public Class FileTests
         Assert.Equal("グループ（10）や データの範囲外です。", qErr)
         Assert.Equal(0, ProcessExchangeFile(2, s.File("none.dat"), 1, exc, nErr, qErr))
         Assert.Equal(-1, nErr)
+
+        ' A file ending in CrLf keeps its rows through every write, and the group past the last is refused.
+        write("g1" & vbCrLf & "g2" & vbCrLf)
+        For Each k In {2, 3, 4}
+            Assert.Equal(1, ProcessExchangeFile(k, p, 2, exc))
+            Assert.Equal(3, read().Length)
+        Next
+        nErr = 0
+        Assert.Equal(0, ProcessExchangeFile(2, p, 3, exc, nErr, qErr))
+        Assert.Equal(-1, nErr)
+        Assert.Equal({"g1", "g2", ""}, read())
     End Sub
 
     <Fact>
@@ -339,6 +352,10 @@ Public Class FileTests
         Assert.False(exi)
         Assert.True(b_XmlInn(p, "設定", n, tags, dat))
         Assert.Equal(2, n)
+        Dim files = s.File("files.xml", "<files><file>a.txt</file></files>"), doc As New Xml.XmlDocument()
+        Assert.True(b_XmlDocAdd(files, "file", "b.txt"))
+        doc.Load(files)
+        Assert.Equal({"a.txt", "b.txt"}, doc.DocumentElement.ChildNodes.Cast(Of Xml.XmlNode).Select(Function(x) x.InnerText))
 
         Dim none = s.File("none.xml"), nErr = 0, qErr = ""
         Assert.False(b_XmlInn(none, "設定", n, tags, dat, nErr, qErr))

@@ -145,6 +145,10 @@ Public Class SystemTests
         Assert.True(started.WaitForExit(5000))
         a_AppOtr(3, "")
         a_AppOtr(2, "")
+        File.Delete(pidFile)
+        a_AppOtr(1, script.Replace("\", "/"))
+        Assert.True(Wait(Function() File.Exists(pidFile) AndAlso File.ReadAllText(pidFile).Trim() <> ""))
+        a_AppOtr(2, "")
 
         Dim id = "FileToolsTestOne", other As Boolean?
         Dim fromOther = Sub()
