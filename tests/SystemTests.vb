@@ -137,8 +137,9 @@ Public Class SystemTests
     Public Sub StartStopAndOneInstance()
         Dim pidFile = s.File("pid"), script = s.File("long.sh", "#!/bin/sh" & vbLf & "echo $$ > " & pidFile.Replace("\", "/") & vbLf & "exec sleep 60" & vbLf)
         Process.Start("chmod", "+x " & script.Replace("\", "/")).WaitForExit()
+        Dim pidWritten As Func(Of Boolean) = Function() File.Exists(pidFile) AndAlso File.ReadAllText(pidFile).Trim() <> ""
         a_AppOtr(1, script.Replace("\", "/"))
-        Assert.True(Wait(Function() File.Exists(pidFile) AndAlso File.ReadAllText(pidFile).Trim() <> ""))
+        Assert.True(Wait(pidWritten))
         Dim started = Process.GetProcessById(CInt(File.ReadAllText(pidFile).Trim()))
         Assert.False(started.HasExited)
         a_AppOtr(2, "")
@@ -147,7 +148,7 @@ Public Class SystemTests
         a_AppOtr(2, "")
         File.Delete(pidFile)
         a_AppOtr(1, script.Replace("\", "/"))
-        Assert.True(Wait(Function() File.Exists(pidFile) AndAlso File.ReadAllText(pidFile).Trim() <> ""))
+        Assert.True(Wait(pidWritten))
         a_AppOtr(2, "")
 
         Dim id = "FileToolsTestOne", other As Boolean?
