@@ -5,9 +5,10 @@
 set -eu
 cd "$(dirname "$0")"
 mkdir -p bin
-for lib in shlwapi mpr shell32; do
+for lib in shlwapi mpr; do
     gcc -shared -fPIC -O2 -Wall -o "bin/lib$lib.so" "$lib.c"
 done
+gcc -shared -fPIC -O2 -Wall -o bin/libshell32.so shell32.c -l:libgdiplus.so.0
 dotnet build control -nologo -v q -o control/out
 mkbundle --simple --machine-config /etc/mono/4.5/machine.config --config /etc/mono/config \
     -o bin/control-panel control/out/ControlPanel.exe >/dev/null

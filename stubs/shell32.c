@@ -1,8 +1,10 @@
-/* Stand-in for shell32.dll on Linux (built as libshell32.so): FindExecutable, the program that
- * opens a file, for q_RefFil. An executable file is its own program; any other file takes the
- * first program that /etc/mailcap names for the MIME type /etc/mime.types gives its extension,
- * looked up on PATH. Returns above 32 on success, 2 when the file is missing, 31 when nothing
- * is associated. */
+/* Stand-in for shell32.dll on Linux (built as libshell32.so, linked with libgdiplus).
+ * FindExecutable, the program that opens a file, for q_RefFil: an executable file is its own
+ * program; any other file takes the first program that /etc/mailcap names for the MIME type
+ * /etc/mime.types gives its extension, looked up on PATH. Returns above 32 on success, 2 when
+ * the file is missing, 31 when nothing is associated.
+ * SHGetFileInfo, a file's icon, for b_AppIco: a blank placeholder icon (a libgdiplus handle,
+ * which Mono's Icon.FromHandle takes), 32x32 or 16x16 with SHGFI_SMALLICON; 0 for a missing file. */
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
@@ -14,6 +16,15 @@
 #define SE_ERR_FNF 2
 #define SE_ERR_NOASSOC 31
 #define FOUND 42
+#define SHGFI_SMALLICON 1
+#define PIXEL_FORMAT_32BPP_ARGB 0x26200A
+
+struct gdiplus_startup_input { unsigned int version; void *callback; int no_thread, no_codecs; };
+int GdiplusStartup(unsigned long *token, const struct gdiplus_startup_input *input, void *output);
+int GdipCreateBitmapFromScan0(int width, int height, int stride, int format, void *scan0,
+                              void **bitmap);
+int GdipCreateHICONFromBitmap(void *bitmap, void **icon);
+int GdipDisposeImage(void *image);
 
 static int mime_type(const char *ext, char *type, size_t size)
 {
@@ -98,4 +109,29 @@ int FindExecutable(const char *file, const char *directory, char *result)
         return SE_ERR_NOASSOC;
     snprintf(result, MAX_PATH, "%s", prog);
     return FOUND;
+}
+
+/* Only hIcon, the first field of SHFILEINFO, is filled. */
+void *SHGetFileInfo(const char *path, int attributes, void **info, int size, int flags)
+{
+    static unsigned long token;
+    struct gdiplus_startup_input input = { 1, NULL, 0, 0 };
+    void *hooks[2], *bitmap = NULL, *icon = NULL;
+    char full[MAX_PATH];
+    int side = (flags & SHGFI_SMALLICON) ? 16 : 32;
+    struct stat st;
+    (void)attributes; (void)size;
+    if (!path) return NULL;
+    snprintf(full, sizeof full, "%s", path);
+    for (char *c = full; *c; c++)       /* Windows paths use "\" */
+        if (*c == '\\') *c = '/';
+    if (stat(full, &st) != 0) return NULL;
+    if (!token && GdiplusStartup(&token, &input, hooks) != 0) return NULL;
+    if (GdipCreateBitmapFromScan0(side, side, 0, PIXEL_FORMAT_32BPP_ARGB, NULL, &bitmap) != 0)
+        return NULL;
+    if (GdipCreateHICONFromBitmap(bitmap, &icon) != 0) icon = NULL;
+    GdipDisposeImage(bitmap);
+    if (!icon) return NULL;
+    info[0] = icon;
+    return (void *)1;
 }

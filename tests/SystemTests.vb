@@ -50,8 +50,13 @@ Public Class SystemTests
         Assert.Equal("", q_RefFil(s.File("none.txt")))
         Assert.Equal("", q_RefFil(s.File("data.unknownext", "x")))
         Dim ico As Drawing.Icon = Nothing
-        Assert.False(b_AppIco("/bin/sh", True, ico))      ' no SHGetFileInfo here: the failure path
-        Assert.Null(ico)
+        Assert.True(b_AppIco(txt, True, ico))
+        Assert.Equal(New Drawing.Size(32, 32), ico.Size)
+        Assert.True(b_AppIco(txt, False, ico))
+        Assert.Equal(New Drawing.Size(16, 16), ico.Size)
+        Dim given = ico
+        Assert.True(b_AppIco(s.File("none.ico"), True, ico))
+        Assert.Same(given, ico)
     End Sub
 
     <Fact>
