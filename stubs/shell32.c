@@ -84,6 +84,12 @@ static int mailcap_program(const char *type, char *out)
     return found;
 }
 
+static void unix_path(char *path)     /* Windows paths use "\" */
+{
+    for (char *c = path; *c; c++)
+        if (*c == '\\') *c = '/';
+}
+
 int FindExecutable(const char *file, const char *directory, char *result)
 {
     char full[MAX_PATH], type[256], prog[MAX_PATH];
@@ -95,8 +101,7 @@ int FindExecutable(const char *file, const char *directory, char *result)
         snprintf(full, sizeof full, "%s/%s", directory, file);
     else
         snprintf(full, sizeof full, "%s", file);
-    for (char *c = full; *c; c++)       /* Windows paths use "\" */
-        if (*c == '\\') *c = '/';
+    unix_path(full);
     if (stat(full, &st) != 0) return SE_ERR_FNF;
     if (S_ISREG(st.st_mode) && access(full, X_OK) == 0) {
         snprintf(result, MAX_PATH, "%s", full);
@@ -123,8 +128,7 @@ void *SHGetFileInfo(const char *path, int attributes, void **info, int size, int
     (void)attributes; (void)size;
     if (!path) return NULL;
     snprintf(full, sizeof full, "%s", path);
-    for (char *c = full; *c; c++)       /* Windows paths use "\" */
-        if (*c == '\\') *c = '/';
+    unix_path(full);
     if (stat(full, &st) != 0) return NULL;
     if (!token && GdiplusStartup(&token, &input, hooks) != 0) return NULL;
     if (GdipCreateBitmapFromScan0(side, side, 0, PIXEL_FORMAT_32BPP_ARGB, NULL, &bitmap) != 0)
