@@ -998,6 +998,9 @@ LeaveProc:
 
             End Select
 
+        Catch ex As System.Threading.AbandonedMutexException
+            '前のプロセスが解放せずに終了した（所有権は取得済み）
+            b_AppOne = True
         Catch ex As Exception
         End Try
 
@@ -1161,6 +1164,7 @@ LeaveProc:
                 nRetErr = .Number
                 qRetErr = .Description
             End With
+            FileClose(nFil)
             TryReadQuotedLine = False
         End Try
 

@@ -920,6 +920,7 @@ Partial Module CommonUtils
                 nRetErr = .Number
                 qRetErr = .Description
             End With
+            FileClose(nFil)
             b_Ret = False
         End Try
 
@@ -968,6 +969,7 @@ Partial Module CommonUtils
                 nRetErr = .Number
                 qRetErr = .Description
             End With
+            FileClose(nFil)
             b_Ret = False
         End Try
 

@@ -48,6 +48,7 @@ Partial Module CommonUtils
                 nRetErr = .Number
                 qRetErr = .Description
             End With
+            FileClose(nHFil)
 
             bRet = False
         End Try
@@ -107,6 +108,7 @@ Partial Module CommonUtils
                 nRetErr = .Number
                 qRetErr = .Description
             End With
+            FileClose(nHFil)
 
             bRet = False
         End Try

@@ -79,6 +79,8 @@ Partial Module CommonUtils
                         Exit Do
                     Catch oExc
                         nDay = nDay - 1
+                        '日を減らしても作れない日付（月が 0 や 13 以上、日が 0）は空で返す
+                        If nDay < 1 Then Return qDte
                     End Try
                 Loop
 
@@ -536,7 +538,17 @@ Partial Module CommonUtils
         Dim MacAdr As String
 
         ' コンピュータネットワークインターフェースカードのMacアドレスを取得する
-        MacAdr = System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces()(0).GetPhysicalAddress().ToString
+        ' ループバック・トンネル・停止中・アドレスなしのインターフェースは飛ばす（該当なしは空）
+        MacAdr = ""
+        For Each oNic As System.Net.NetworkInformation.NetworkInterface In System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces()
+            If oNic.NetworkInterfaceType <> System.Net.NetworkInformation.NetworkInterfaceType.Loopback _
+                AndAlso oNic.NetworkInterfaceType <> System.Net.NetworkInformation.NetworkInterfaceType.Tunnel _
+                AndAlso oNic.OperationalStatus = System.Net.NetworkInformation.OperationalStatus.Up _
+                AndAlso oNic.GetPhysicalAddress().GetAddressBytes().Length > 0 Then
+                MacAdr = oNic.GetPhysicalAddress().ToString
+                Exit For
+            End If
+        Next
         ' Macアドレスを返却する
         Return MacAdr
     End Function

@@ -107,8 +107,8 @@ Partial Public Module CommonUtils
     Public q0XsvPaySubA() As String '店コード店名の配列
     '-----------------------------------------------------------------------------------------------------
     'API
-    Public Declare Sub GetSystemTime Lib "kernel32.dll" (ByVal lpSytemTime As SYSTEMTIME)
-    Public Declare Function CancelWaitableTimer Lib "kernel32" (ByVal hTimer As Long) As Boolean
+    Public Declare Sub GetSystemTime Lib "kernel32.dll" (ByRef lpSytemTime As SYSTEMTIME)
+    Public Declare Function CancelWaitableTimer Lib "kernel32" (ByVal hTimer As Integer) As Boolean
     Public Declare Function CreateWaitableTimer Lib "kernel32" Alias "CreateWaitableTimerA" (ByVal lpSemaphoreAttributes As Integer, ByVal bManualReset As Boolean, ByVal lpName As String) As Integer
     Public Declare Function EnableWindow Lib "user32.dll" (ByVal hWnd As Integer, ByVal bEnable As Boolean) As Integer
     Public Declare Function ExitWindowsEx Lib "user32.dll" (ByVal uFlags As Integer, ByVal dwReserved As Integer) As Integer

@@ -35,7 +35,10 @@ Public Class SystemTests
         Assert.True(b_NetDrvOff("Q:", False))
         Assert.False(b_NetDrvOff("Q:", False))
         Assert.True(b_NetCom())
-        Assert.Matches("^([0-9A-F]{2})*$", q_MacAdr())
+        ' the address of an adapter that is up and not loopback, "" when there is none
+        Dim ups = Directory.GetDirectories("/sys/class/net").Where(Function(d) Path.GetFileName(d) <> "lo" AndAlso File.ReadAllText(d & "/operstate").Trim() = "up").
+            Select(Function(d) File.ReadAllText(d & "/address").Trim().Replace(":", "").ToUpper()).ToList()
+        If ups.Count = 0 Then Assert.Equal("", q_MacAdr()) Else Assert.Contains(q_MacAdr(), ups)
     End Sub
 
     <Fact>
