@@ -425,11 +425,12 @@ Partial Module CommonUtils
                        Optional ByRef qRetErr As String = "") As Boolean
 
         Dim bRet As Boolean = True
+        Dim oBmp As Drawing.Bitmap = Nothing
 
         Try
             ' A Bitmap built from a file keeps that file open until Dispose, so qImgChg has to be
             ' a different path from qImgOrg.
-            Dim oBmp As New Drawing.Bitmap(qImgOrg)
+            oBmp = New Drawing.Bitmap(qImgOrg)
 
             ' nKndImg values 2 to 9 pick a format; every other value, including 0 and 1, saves as
             ' BMP. The image is saved at its original size and only the encoding changes.
@@ -469,6 +470,7 @@ Partial Module CommonUtils
                 nRetErr = .Number
                 qRetErr = .Description
             End With
+            If oBmp IsNot Nothing Then oBmp.Dispose()
 
             bRet = False
         End Try
@@ -507,10 +509,11 @@ Partial Module CommonUtils
         Dim bRet As Boolean = True
         Dim nHSiz As Integer = 0
         Dim nVSiz As Integer = 0
+        Dim oBmp As Drawing.Bitmap = Nothing
+        Dim oThum As Drawing.Image = Nothing
 
         Try
-            Dim oBmp As New Drawing.Bitmap(qImgOrg)
-            Dim oThum As Drawing.Image
+            oBmp = New Drawing.Bitmap(qImgOrg)
 
             ' With nKndSIz 2, the width and height are scale factors. For example, 800 x 600 at
             ' 0.25 gives 200 x 150. CInt rounds halves to even, so 2.5 becomes 2. Any other
@@ -566,6 +569,8 @@ Partial Module CommonUtils
                 nRetErr = .Number
                 qRetErr = .Description
             End With
+            If oBmp IsNot Nothing Then oBmp.Dispose()
+            If oThum IsNot Nothing Then oThum.Dispose()
 
             bRet = False
         End Try
@@ -590,7 +595,7 @@ Partial Module CommonUtils
         Dim bRet As Boolean = False
         Dim Reg As String = ""
 
-        Reg = "^[A-Z0-9._%+-]+@[A-Z0-9.-]+\.[A-Z]{2,4}$"
+        Reg = "^[A-Z0-9._%+-]+@[A-Z0-9.-]+\.[A-Z]{2,}$"
         If System.Text.RegularExpressions.Regex.IsMatch(qAdr, Reg, System.Text.RegularExpressions.RegexOptions.IgnoreCase) = True Then
             bRet = True
         End If

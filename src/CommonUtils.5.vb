@@ -96,13 +96,14 @@ Partial Module CommonUtils
         Dim b_RtnVal As Boolean = False
         Dim qUri As String = ""
         Dim qPthSvr As String = ""
+        Dim w As Net.WebClient = Nothing
 
         Try
             'ファイル・アップロード
             If q_StrRit(qSvr, 1, 0) <> "/" Then qSvr = qSvr & "/"
             qUri = qSvr & qFil
             qPthSvr = q_AddYen(qPthLcl) & qFil
-            Dim w As New Net.WebClient()
+            w = New Net.WebClient()
             w.Credentials = New System.Net.NetworkCredential(qLgi, qPwd)
             w.UploadFile(qUri, qPthSvr)
             w.Dispose()
@@ -112,6 +113,7 @@ Partial Module CommonUtils
                 nRetErr = .Number
                 qRetErr = .Description
             End With
+            If w IsNot Nothing Then w.Dispose()
             Exit Function
         End Try
         b_RtnVal = True
@@ -131,6 +133,7 @@ Partial Module CommonUtils
         Dim b_RtnVal As Boolean = False
         Dim qUri As String = ""
         Dim qPthSvr As String = ""
+        Dim w As Net.WebClient = Nothing
 
         Try
             'ファイル・アップロード
@@ -138,7 +141,7 @@ Partial Module CommonUtils
             qUri = qSvr & qFilSvr
             qPthSvr = q_AddYen(qPthLcl) & qFilLcl
 
-            Dim w As New Net.WebClient()
+            w = New Net.WebClient()
             w.Credentials = New System.Net.NetworkCredential(qLgi, qPwd)
             w.UploadFile(qUri, qPthSvr)
             w.Dispose()
@@ -148,6 +151,7 @@ Partial Module CommonUtils
                 nRetErr = .Number
                 qRetErr = .Description
             End With
+            If w IsNot Nothing Then w.Dispose()
             Exit Function
         End Try
         b_RtnVal = True
@@ -169,10 +173,11 @@ Partial Module CommonUtils
         Dim qUri As String = ""
         Dim qPthSvr As String = ""
         Dim qPthTmp As String = q_AddYen(qPthLcl)
+        Dim w As Net.WebClient = Nothing
 
         Try
             If q_StrRit(qSvr, 1, 0) <> "/" Then qSvr = qSvr & "/"
-            Dim w As New Net.WebClient()
+            w = New Net.WebClient()
             w.Credentials = New System.Net.NetworkCredential(qLgi, qPwd)
             For nCnt = 1 To nFilS
                 qUri = qSvr & qFilA(nCnt)
@@ -187,6 +192,7 @@ Partial Module CommonUtils
                 nRetErr = .Number
                 qRetErr = .Description
             End With
+            If w IsNot Nothing Then w.Dispose()
             Exit Function
         End Try
         b_RtnVal = True
@@ -201,15 +207,17 @@ Partial Module CommonUtils
                               ) As Boolean
         Dim b_RtnVal As Boolean = False
         Dim nRdThru As Integer = 0
+        Dim resStrm As Stream = Nothing
+        Dim fs As FileStream = Nothing
 
         Try
             Dim req As HttpWebRequest = DirectCast( _
                HttpWebRequest.Create(qUrlFil), HttpWebRequest)
             Dim res As HttpWebResponse = DirectCast( _
                req.GetResponse(), HttpWebResponse)
-            Dim resStrm As Stream = res.GetResponseStream()
+            resStrm = res.GetResponseStream()
 
-            Dim fs As New FileStream( _
+            fs = New FileStream( _
                qPthFil, FileMode.Create, FileAccess.Write)
             Do
                 nRdThru = resStrm.ReadByte()
@@ -227,6 +235,8 @@ Partial Module CommonUtils
                 nRetErr = .Number
                 qRetErr = .Description
             End With
+            If fs IsNot Nothing Then fs.Close()
+            If resStrm IsNot Nothing Then resStrm.Close()
             Exit Function
         End Try
         b_RtnVal = True
@@ -250,10 +260,11 @@ Partial Module CommonUtils
             Case Else
                 qEnc = "SHIFT-JIS"
         End Select
+        Dim stm As Stream = Nothing
 
         Try
             Dim w As New Net.WebClient()
-            Dim stm As Stream = w.OpenRead(qUrlFil)
+            stm = w.OpenRead(qUrlFil)
             Dim trd As StreamReader = New StreamReader( _
                                                        stm _
                                                      , System.Text.Encoding.GetEncoding(qEnc) _
@@ -275,6 +286,7 @@ Partial Module CommonUtils
                 nRetErr = .Number
                 qRetErr = .Description
             End With
+            If stm IsNot Nothing Then stm.Close()
             Exit Function
         End Try
 
@@ -299,6 +311,8 @@ Partial Module CommonUtils
             Dim converter As New System.Drawing.ImageConverter()
             Dim img As Image = CType(converter.ConvertFrom(imageData), Image)
             img.Save(qSvePic)
+            img.Dispose()
+            w.Dispose()
         Catch ex As Exception
             '例外が発生した時の処理
             With Err()
@@ -521,8 +535,9 @@ Partial Module CommonUtils
                                , Optional ByRef qRetErr As String = "" _
                                  ) As Boolean
         Dim b_RtnVal As Boolean = False
+        Dim xtr As XmlTextReader = Nothing
         Try
-            Dim xtr As New XmlTextReader(qPthFil)
+            xtr = New XmlTextReader(qPthFil)
 
             While (xtr.Read())
                 If xtr.NodeType = XmlNodeType.Element Then
@@ -541,6 +556,7 @@ Partial Module CommonUtils
                 nRetErr = .Number
                 qRetErr = .Description
             End With
+            If xtr IsNot Nothing Then xtr.Close()
             Exit Function
         End Try
         b_RtnVal = True
@@ -564,8 +580,9 @@ Partial Module CommonUtils
         nSizMax = SampleFormHeight
         ReDim qRetTagA(nSizMax + 1)
         ReDim qRetDatA(nSizMax + 1)
+        Dim reader As XmlTextReader = Nothing
         Try
-            Dim reader As XmlTextReader = New XmlTextReader(qPthFil)
+            reader = New XmlTextReader(qPthFil)
 
             '現在のノードを読み込む
             While (reader.Read())
@@ -599,6 +616,7 @@ Partial Module CommonUtils
                 nRetErr = .Number
                 qRetErr = .Description
             End With
+            If reader IsNot Nothing Then reader.Close()
             bRtn = False
         End Try
         Return bRtn
@@ -640,6 +658,7 @@ Partial Module CommonUtils
                 nRetErr = .Number
                 qRetErr = .Description
             End With
+            xw.Close()
             bRtn = False
         End Try
         Return bRtn

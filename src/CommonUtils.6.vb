@@ -459,9 +459,9 @@ JmpEnd:
     ''' <param name="nNumU">(Int)個数の上限値</param>
     ''' <returns>(Int)サイズ, nNumL≦(Int)戻り値＜nNumU</returns>
     Public Function n_Rnd(nNumL As Integer, nNumU As Integer) As Integer
-        Dim z0Ret As Integer = Nothing, z0Rnd As Random
-        ' 乱数インスタンス生成
-        z0Rnd = New Random()
+        Dim z0Ret As Integer = Nothing
+        ' 乱数インスタンス生成（初回のみ：呼ぶたびに作ると時刻の種が重なり同じ値が続く）
+        Static z0Rnd As New Random()
         ' 乱数を生成する
         z0Ret = z0Rnd.Next(nNumL, nNumU)
         Return (z0Ret)
@@ -746,6 +746,7 @@ JmpEnd:
             End With
         Catch ex As Exception
             ' 失敗
+            If z0Img IsNot Nothing Then z0Img.Dispose()
         End Try
         Return (z0Ret)
     End Function
@@ -792,7 +793,7 @@ JmpEnd:
         z0Day += 10000
         Dim qBufRet1 As String = z0Day.ToString
 
-        Dim qTme As String = q_Tme(-1) ' 13:41:34.6669
+        Dim qTme As String = q_Tme(-1) ' 13:41:34
         z0Hor = ParseInt(q_StrLft(qTme, 2, 0)) * 60 * 60
         z0Min = ParseInt(q_StrMid(qTme, 4, 2, 0)) * 60
         z0Sec = ParseInt(q_StrRit(qTme, 2, 0))

@@ -493,11 +493,13 @@ Partial Module CommonUtils
             qEnc = "Shift_JIS"
         End If
 
+        Dim strm As System.IO.Stream = Nothing
+
         '指定したWebサイトのデータを取得する
         Try
             Dim client As New System.Net.WebClient()
             'データをダウンロードする
-            Dim strm As System.IO.Stream = client.OpenRead(qUrl)
+            strm = client.OpenRead(qUrl)
             '指定したエンコーディングで読み取る
             Dim encoding As System.Text.Encoding =
                 System.Text.Encoding.GetEncoding(qEnc)
@@ -510,7 +512,7 @@ Partial Module CommonUtils
             strm.Close()
 
         Catch ex As Exception
-
+            If strm IsNot Nothing Then strm.Close()
         End Try
 
         Return qHtml

@@ -547,6 +547,7 @@ Partial Public Module CommonUtils
         ' Drawing on a CreateGraphics surface is not kept, so the next repaint erases it.
         oBrs = New Drawing2D.LinearGradientBrush(oGra.VisibleClipBounds, oClr1, oClr2, oDir)
         oGra.FillRectangle(oBrs, oGra.VisibleClipBounds)
+        oBrs.Dispose()
         ' The Graphics passed in is disposed here, so the caller cannot draw with it after this
         ' call.
         oGra.Dispose()
