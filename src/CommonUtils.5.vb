@@ -436,7 +436,7 @@ Partial Module CommonUtils
             '一つ目だけ操作する場合
             nodeList = docRoot.GetElementsByTagName(qDelTag)
             If nodeList.Count > 0 Then
-                docRoot.RemoveChild(nodeList.Item(0))
+                nodeList.Item(0).ParentNode.RemoveChild(nodeList.Item(0))
             End If
 
             'ファイルに上書き保存する
