@@ -633,9 +633,10 @@ Partial Module CommonUtils
                                     ) As Boolean
         Dim bRtn As Boolean = True
         Dim nCnt As Integer = 0
-        Dim xw As New XmlTextWriter(qPthFil, New System.Text.UTF8Encoding())
+        Dim xw As XmlTextWriter = Nothing
 
         Try
+            xw = New XmlTextWriter(qPthFil, New System.Text.UTF8Encoding())
             With xw
                 'ルートタグを開く
                 .Formatting = Formatting.Indented
@@ -658,7 +659,7 @@ Partial Module CommonUtils
                 nRetErr = .Number
                 qRetErr = .Description
             End With
-            xw.Close()
+            If xw IsNot Nothing Then xw.Close()
             bRtn = False
         End Try
         Return bRtn

@@ -365,5 +365,6 @@ Public Class FileTests
         Assert.False(b_XmlDocExi(none, "a", exi))
         Assert.False(b_XmlDocRpl(none, "a", "b"))
         Assert.False(b_XmlDocDel(none, "a"))
+        Assert.False(b_XmlOut(s.File("nodir\set.xml"), "設定", 0, {""}, {""}))
     End Sub
 End Class
