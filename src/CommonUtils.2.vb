@@ -520,7 +520,7 @@ Partial Module CommonUtils
         'ツールチップを表示する前に待機する時間
         oTt.InitialDelay = nStt
         '別のコントロールにツールチップを表示する時に要する時間
-        oTt.ReshowDelay = z0Len100
+        oTt.ReshowDelay = 100
         'ツールチップを表示している時間
         oTt.AutoPopDelay = nDsp
         '非アクティブ時でもツールチップを表示するかどうか

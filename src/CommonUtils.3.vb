@@ -211,9 +211,7 @@ Partial Module CommonUtils
         With FD
             FntOrg = New Font(qFntNme, sFntSiz)
             .Font = FntOrg         '初期表示フォントを設定
-            ' MaxClassCount (99) is reused as the largest point size, so the dialog allows 3 to
-            ' 99.
-            .MaxSize = MaxClassCount         '選択できる最大のポイント数
+            .MaxSize = 99         '選択できる最大のポイント数
             .MinSize = 3
             .FontMustExist = True  '存在しないフォントが選択されたとき警告
             .ShowEffects = False    '取り消し線・下線などの設定は表示しない
@@ -307,7 +305,7 @@ Partial Module CommonUtils
         Dim qPth As String = ""
         Dim qFil As String = ""
 
-        nSiz = SampleFormHeight
+        nSiz = 1000
         ' The array starts with indexes 0 to 1000. Index 0 is never filled, because the count is
         ' raised before each store.
         ReDim qRetFilA(nSiz)
@@ -319,10 +317,10 @@ Partial Module CommonUtils
             qPth = q_AddYen(qPth)
             For Each qFilOne As String In System.IO.Directory.GetFiles(qPth, qFil)
                 nRetExiS = nRetExiS + 1
-                ' Grows by SampleFormHeight when the count reaches the upper bound. With a step of
-                ' 1000, the 1000th file raises the bound to 2000 before it is stored.
+                ' Grows by 1000 when the count reaches the upper bound, so the 1000th file raises
+                ' the bound to 2000 before it is stored.
                 If nRetExiS >= nSiz Then
-                    nSiz = nSiz + SampleFormHeight
+                    nSiz = nSiz + 1000
                     ReDim Preserve qRetFilA(nSiz)
                 End If
                 qRetFilA(nRetExiS) = qFilOne

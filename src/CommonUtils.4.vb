@@ -292,10 +292,10 @@ Partial Module CommonUtils
                     End If
 
                     a_ClpAryRow(qTxtIO, nLin, qLinA)
-                    ' The cap of 999 matches the 999 rows SaveGroups writes, and GroupRecords must
-                    ' allow index 999. Lines past 999 are dropped silently.
-                    If nLin > 999 Then
-                        nLin = 999
+                    ' The cap matches the MaxGroupCount rows SaveGroups writes, the last index of
+                    ' GroupRecords. Lines past it are dropped silently.
+                    If nLin > MaxGroupCount Then
+                        nLin = MaxGroupCount
                     End If
 
                     For nRow = 1 To nLin
@@ -377,14 +377,15 @@ Partial Module CommonUtils
 
         Dim qTxtIO As String = ""
 
-        ' All 999 rows are always written, used or not. Each line carries nCla, qCla, qGrp and the
-        ' file count, followed by a trailing tab. qExt is not saved, even though LoadGroups reads
-        ' column 5 into it.
-        For nRow = 1 To 999
+        ' All MaxGroupCount rows are always written, used or not. Each line carries nCla, qCla,
+        ' qGrp and the file count, followed by a trailing tab. qExt is not saved, even though
+        ' LoadGroups reads column 5 into it.
+        For nRow = 1 To MaxGroupCount
             With GroupRecords(nRow)
                 ' Only the row numbered nGrpPrc takes its count from nGrpFilS, and GroupRecords
                 ' itself is not changed. For example, nGrpPrc = 3 and nGrpFilS = 12 write "12" in
-                ' row 3 whatever .nFilS holds. An nGrpPrc outside 1 to 999 overrides no row.
+                ' row 3 whatever .nFilS holds. An nGrpPrc outside 1 to MaxGroupCount overrides no
+                ' row.
                 If nRow = nGrpPrc Then
                     nGrpFilS1 = nGrpFilS
                 Else

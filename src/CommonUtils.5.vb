@@ -577,7 +577,7 @@ Partial Module CommonUtils
         Dim bDatSet As Boolean = False
 
         nRetInnS = 0
-        nSizMax = SampleFormHeight
+        nSizMax = 1000
         ReDim qRetTagA(nSizMax + 1)
         ReDim qRetDatA(nSizMax + 1)
         Dim reader As XmlTextReader = Nothing
@@ -591,7 +591,7 @@ Partial Module CommonUtils
                     If reader.Name <> qTagRoot Then
                         nRetInnS = nRetInnS + 1
                         If nRetInnS >= nSizMax Then
-                            nSizMax = nSizMax + SampleFormHeight
+                            nSizMax = nSizMax + 1000
                             ReDim Preserve qRetTagA(nSizMax)
                             ReDim Preserve qRetDatA(nSizMax)
                         End If

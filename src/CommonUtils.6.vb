@@ -307,7 +307,7 @@ JmpEnd:
 
         Dim qBuf() As String ' ルートフォルダー内の一覧バッファ
         Dim qBufSub() As String = New String(0) {} ' ( - )シムルーチン用バッファ
-        z0Siz = SampleFormHeight : ReDim qBuf(z0Siz + 1)
+        z0Siz = 1000 : ReDim qBuf(z0Siz + 1)
         Try
             ' ルートフォルダの直下にはあるが、システムフォルダを除く処理
             For Each qBufFol As String In My.Computer.FileSystem.GetDirectories(qFolBas, FileIO.SearchOption.SearchTopLevelOnly)
@@ -317,10 +317,10 @@ JmpEnd:
                 ' システムフォルダー または ごみ箱を除く
                 If qFolNme <> "System Volume Information" AndAlso qFolNme <> "$RECYCLE.BIN" Then
                     z0Ret += 1
-                    ' qBuf grows in steps of SampleFormHeight. The 1001st folder raises capacity
-                    ' from 1000 to 2000, and slot 0 stays unused.
+                    ' qBuf grows in steps of 1000. The 1001st folder raises capacity from 1000 to
+                    ' 2000, and slot 0 stays unused.
                     If z0Ret > z0Siz Then
-                        z0Siz += SampleFormHeight
+                        z0Siz += 1000
                         ReDim Preserve qBuf(z0Siz + 1)
                     End If
                     qBuf(z0Ret) = qBufFol '(フォルダー名)
@@ -440,7 +440,7 @@ JmpEnd:
 
         Try
             For Each z0VerbA As String In oPsi.Verbs
-                If z0Cnt <= z0Siz Then : z0Siz += SampleFormHeight : ReDim Preserve qRetVervA(1 + z0Siz) : End If
+                If z0Cnt <= z0Siz Then : z0Siz += 1000 : ReDim Preserve qRetVervA(1 + z0Siz) : End If
                 z0Cnt += 1
                 qRetVervA(z0Cnt) = z0VerbA
             Next

@@ -402,8 +402,8 @@ Partial Module CommonUtils
         Dim qFil As String = ""
 
         Select Case nPtn
-            Case 1 To 999
-                qFil = o0App.qFilDat & q_StrRit(CStr(SampleFormHeight + nPtn), 3, 0) & PatternExtension
+            Case 1 To MaxPatternSize
+                qFil = o0App.qFilDat & q_StrRit(CStr(1000 + nPtn), 3, 0) & PatternExtension
         End Select
 
         Return qFil

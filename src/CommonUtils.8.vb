@@ -333,8 +333,8 @@ Partial Module CommonUtils
             ' written "09:30:05".
             Case 0 To 235959
                 nHou = nTme \ 10000
-                nMin = (nTme Mod 10000) \ z0Len100
-                nSec = nTme Mod z0Len100
+                nMin = (nTme Mod 10000) \ 100
+                nSec = nTme Mod 100
 
                 ' A part out of range, such as minute 60 in 126000, leaves qTme empty. So does any
                 ' value below 0 other than -1.
@@ -346,9 +346,9 @@ Partial Module CommonUtils
                                     Case 0 To 59
                                         ' Adding 100 before taking the right two digits pads each
                                         ' part to two places, so hour 9 becomes 109 and then "09".
-                                        qTme = Right((nHou + z0Len100).ToString, 2) & ":" _
-                                             & Right((nMin + z0Len100).ToString, 2) & ":" _
-                                             & Right((nSec + z0Len100).ToString, 2)
+                                        qTme = Right((nHou + 100).ToString, 2) & ":" _
+                                             & Right((nMin + 100).ToString, 2) & ":" _
+                                             & Right((nSec + 100).ToString, 2)
                                 End Select
                         End Select
                 End Select

@@ -275,10 +275,9 @@ Partial Public Module CommonUtils
     'デバッグ
     Public Sub a_Debug(ByVal qOut As String)
     End Sub
-    Public Sub a_DelTmp(Optional ByVal qFolDel As String = "C:\ProgramWaTmp\")
+    Public Sub a_DelTmp(Optional ByVal qFolDel As String = TempFolderPath)
         Try
-            ' The folder is deleted only when it exists, and any error is swallowed. The default
-            ' path is the same as TempFolderPath.
+            ' The folder is deleted only when it exists, and any error is swallowed.
             If My.Computer.FileSystem.DirectoryExists(qFolDel) Then
                 DummyFlag = b_FolDel(qFolDel, 0, "")
             End If
