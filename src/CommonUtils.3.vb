@@ -7,8 +7,6 @@ Imports System.Text
 
 Partial Module CommonUtils
 
-    Private _instanceMutex As System.Threading.Mutex
-
     Public Function b_Dev() As Boolean
         'Function    :開発環境(bin\Debug または bin\Release)から実行されているかどうか
         'Return      :True  = 開発環境, False = それ以外

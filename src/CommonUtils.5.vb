@@ -76,7 +76,7 @@ Partial Module CommonUtils
             '例外が発生した時の処理
             With Err()
                 nRetErr = .Number
-                qRetErr = Err.Description
+                qRetErr = .Description
             End With
             Exit Function
         End Try
@@ -274,8 +274,6 @@ Partial Module CommonUtils
                 qRetGet = ""
             End If
             trd.Close()
-            stm.Close()
-            'ポイント
             stm.Close()
             trd.Dispose()
             stm.Dispose()
@@ -818,7 +816,7 @@ Partial Module CommonUtils
         Dim w_RtnNum As Decimal = 0
         Try
             Select Case dNum
-                Case 0, 0
+                Case 0
                 Case Else
                     w_RtnNum = New Decimal(dNum)
             End Select

@@ -804,7 +804,6 @@ JmpEnd:
         Dim qBufRet2 As String = z0Tme.ToString
 
         qRet = qBufRet1 & qBufRet2
-JmpEnd:
         Return (qRet)
     End Function
 
@@ -903,7 +902,6 @@ Jump_End:
             z0Ret = qTxt.Replace(vbCr, "").Replace(vbLf, "")
         Catch ex As Exception
         End Try
-JmpEnd:
         Return (z0Ret)
 
     End Function

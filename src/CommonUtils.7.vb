@@ -6,11 +6,6 @@ Imports System.Text
 Partial Module CommonUtils
 
     '------------------------------------------------------------------------------
-
-    '------------------------------------------------------------------------------
-
-
-    '------------------------------------------------------------------------------
     '日付変換
     Public Function FormatDate(nDte As Integer, Optional bEra As Boolean = False, Optional nSty As Integer = 11) As String
 
@@ -69,7 +64,7 @@ Partial Module CommonUtils
                 Dim oExc As Exception
 
                 nYea = nDte \ 10000
-                nMon = CInt((nDte Mod 10000) \ 100)
+                nMon = (nDte Mod 10000) \ 100
                 nDay = nDte Mod 100
 
                 'エクセプション終了日付を補正
@@ -467,7 +462,7 @@ Partial Module CommonUtils
                 a_ClpAryCol(qClp, nCol, qBwk)               '区切りの配列を取得
 
                 If nNbr <= nCol Then
-                    q_GetInClp = CStr(qBwk(nNbr))
+                    q_GetInClp = qBwk(nNbr)
                 End If
             Case 2
                 '改行の位置
@@ -475,7 +470,7 @@ Partial Module CommonUtils
                 a_ClpAryRow(qClp, nRow, qBwk)               '改行の配列を取得
 
                 If nNbr <= nRow Then
-                    q_GetInClp = CStr(qBwk(nNbr))
+                    q_GetInClp = qBwk(nNbr)
                 End If
         End Select
 
@@ -618,7 +613,7 @@ Partial Module CommonUtils
                     Case 48 To 56, 65 To 89, 97 To 121
                         '1～8,A～Y,a～y（次の文字）
 
-                        qNbr = q_StrLft(qNbrNow, nPos - 1, 0) & CStr(Chr(nAsc + 1)) & qTmp
+                        qNbr = q_StrLft(qNbrNow, nPos - 1, 0) & Chr(nAsc + 1) & qTmp
                         qEnd = "end"
                         Exit Do
                     Case 57
