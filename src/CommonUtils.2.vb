@@ -911,21 +911,21 @@ LeaveProc:
 
         b_AppIco = False
 
-        Dim nBig As Integer
+        Dim nSiz As Integer
         Dim nIcon As Integer
         Dim nLarge As Integer
         Dim nSmall As Integer
         Dim uSHFI As SHFILEINFO
-        nBig = 0
+        nSiz = 0
         nIcon = &H100   'SHGFI_ICON
         nLarge = 0      'SHGFI_LARGEICON
         nSmall = 1      'SHGFI_SMALLICON
 
         '大きいアイコンを取得するか、小さいアイコンを取得するか選択
         If bLarge = True Then
-            nBig = nLarge
+            nSiz = nLarge
         Else
-            nBig = nSmall
+            nSiz = nSmall
         End If
 
         Try
@@ -935,7 +935,7 @@ LeaveProc:
 
             If Not SHGetFileInfo(qPthFil, 0, uSHFI, _
             Runtime.InteropServices.Marshal.SizeOf(uSHFI), _
-            nIcon Or nBig).Equals(IntPtr.Zero) Then
+            nIcon Or nSiz).Equals(IntPtr.Zero) Then
                 'Iconの取得に成功した時、Iconオブジェクトに変換する
                 oRetIco = System.Drawing.Icon.FromHandle(uSHFI.hIcon)
             End If

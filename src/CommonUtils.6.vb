@@ -429,9 +429,9 @@ JmpEnd:
 
     ''' <summary> 関連動作 </summary>
     ''' <param name="qPthFil"> 対象ファイルのフルパス </param>
-    ''' <param name="qRetVervA"> (Ret)関連動作の配列名 </param>
+    ''' <param name="qRetVerbA"> (Ret)関連動作の配列名 </param>
     ''' <returns> (Int)関連動作の数、エラー= 0 </returns>
-    Public Function n_RefVerbS(qPthFil As String, ByRef qRetVervA() As String) As Integer
+    Public Function n_RefVerbS(qPthFil As String, ByRef qRetVerbA() As String) As Integer
         Dim z0Siz As Integer = 0 ' 一覧のサイズ
         Dim z0Cnt As Integer = 0 ' 実際の数
         Dim z0Col As Integer = 0 ' (Ret) 関連動作の数 ( 0 )結果が無い場合、または、エラー時
@@ -439,15 +439,15 @@ JmpEnd:
         Dim oPsi As New ProcessStartInfo(qPthFil)
 
         Try
-            For Each z0VerbA As String In oPsi.Verbs
-                If z0Cnt <= z0Siz Then : z0Siz += 1000 : ReDim Preserve qRetVervA(1 + z0Siz) : End If
+            For Each z0Verb As String In oPsi.Verbs
+                If z0Cnt <= z0Siz Then : z0Siz += 1000 : ReDim Preserve qRetVerbA(1 + z0Siz) : End If
                 z0Cnt += 1
-                qRetVervA(z0Cnt) = z0VerbA
+                qRetVerbA(z0Cnt) = z0Verb
             Next
             z0Col = z0Cnt
             ' With no verbs the array ends with two empty slots and 0 is returned. A file type
             ' with no association gives no verbs.
-            ReDim Preserve qRetVervA(1 + z0Col)
+            ReDim Preserve qRetVerbA(1 + z0Col)
         Catch ex As Exception
             ' エラー
         End Try
@@ -712,9 +712,9 @@ JmpEnd:
     ''' <summary> 画像のリサイズ </summary>
     ''' <param name="qPthFil"> ファイルの完全パス </param>
     ''' <param name="nResWid"> 新画像のサイズ 幅 </param>
-    ''' <param name="oResHei"> 新画像のサイズ 高さ </param>
+    ''' <param name="nResHei"> 新画像のサイズ 高さ </param>
     ''' <returns> 新画像オブジェクト, 失敗= Nothing </returns>
-    Public Function o_ImgResize2(qPthFil As String, nResWid As Integer, oResHei As Integer) As Image
+    Public Function o_ImgResize2(qPthFil As String, nResWid As Integer, nResHei As Integer) As Image
         Dim z0Ret As Image = Nothing
         Dim z0Img As Image = Nothing
         Dim z0Scl As Single = 0.0F
@@ -725,7 +725,7 @@ JmpEnd:
                 'サイズ(Size構造体)を縮小した画像に変更する
                 'Width, Height は Int の値
                 z0Scl = s_Cchg((nResWid / .Width).ToString)
-                z0sclY = s_Cchg((oResHei / .Height).ToString)
+                z0sclY = s_Cchg((nResHei / .Height).ToString)
                 z0Scl = Math.Min(z0Scl, z0sclY)
 
                 Dim itemSz As New Size(ParseInt((z0Scl * .Width).ToString), ParseInt((z0Scl * .Height).ToString))

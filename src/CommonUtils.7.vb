@@ -575,12 +575,12 @@ Partial Module CommonUtils
             nLen = nLenB
         End If
 
-        Dim ascii As System.Text.Encoding = System.Text.Encoding.GetEncoding("Shift_JIS")
-        Dim sjisData As Byte() = ascii.GetBytes(qTxt)
+        Dim sjis As System.Text.Encoding = System.Text.Encoding.GetEncoding("Shift_JIS")
+        Dim sjisData As Byte() = sjis.GetBytes(qTxt)
         If nLenB > 0 Then
-            qStr = ascii.GetString(sjisData, nStt - 1, nLen)
+            qStr = sjis.GetString(sjisData, nStt - 1, nLen)
         Else
-            qStr = ascii.GetString(sjisData, nStt - 1, sjisData.Length - nStt + 1)
+            qStr = sjis.GetString(sjisData, nStt - 1, sjisData.Length - nStt + 1)
         End If
 
 
@@ -1035,7 +1035,7 @@ Partial Module CommonUtils
             'キーを設定する
             Dim key As Byte() = System.Text.Encoding.UTF8.GetBytes(qKey)
 
-            'キーとIVの値をResixAryAの戻り値に変更
+            'キーとIVの値をbyt_ResizeAryAの戻り値に変更
             des.Key = byt_ResizeAryA(des.Key.Length, key)
             des.IV = byt_ResizeAryA(des.IV.Length, key)
 
@@ -1101,7 +1101,7 @@ Partial Module CommonUtils
             'キーを設定する
             Dim key As Byte() = System.Text.Encoding.UTF8.GetBytes(qKey)
 
-            'キーとIVの値をResixAryAの戻り値に変更
+            'キーとIVの値をbyt_ResizeAryAの戻り値に変更
             des.Key = byt_ResizeAryA(des.Key.Length, key)
             des.IV = byt_ResizeAryA(des.IV.Length, key)
 
